@@ -757,7 +757,7 @@ Public Class ISODefsXML
                     For j = 0 To ct.Length - 1
                         ISO11783_TaskData.Customers(total + j) = ct(j)
                     Next
-                Case "DEV"
+                Case "DVC"
                     Dim dev() As Device = ReadDevices(iNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Devices IsNot Nothing Then
