@@ -2019,9 +2019,9 @@ Public Class ISODefsXML
                     For j As Integer = 0 To ISO11783_TaskData.Partfields(i).Points.Length - 1
                         sw.Write("<PNT A=" & qt & SECS.Escape(ISO11783_TaskData.Partfields(i).Points(j).PointType) & qt)
                         If ValueExists(ISO11783_TaskData.Partfields(i).Points(j).PointDesignator) Then
-                            sw.Write(" B=" & qt & ISO11783_TaskData.Partfields(i).Points(j).PointDesignator & qt)
+                            sw.Write(" B=" & qt & SECS.Escape(ISO11783_TaskData.Partfields(i).Points(j).PointDesignator) & qt)
                         End If
-                        sw.Write(" C=" & qt & ISO11783_TaskData.Partfields(i).Points(j).PositionNorth & qt _
+                        sw.Write(" C=" & qt & SECS.Escape(ISO11783_TaskData.Partfields(i).Points(j).PositionNorth) & qt _
                             & " D=" & qt & SECS.Escape(ISO11783_TaskData.Partfields(i).Points(j).PositionEast) & qt)
                         If ValueExists(ISO11783_TaskData.Partfields(i).Points(j).PositionUp) Then
                             sw.Write(" E=" & qt & SECS.Escape(ISO11783_TaskData.Partfields(i).Points(j).PositionUp) & qt)
