@@ -61,7 +61,8 @@ Public Class ISODefsXML
     Public StructureLevels As New List(Of StructureLevel)
     ''' <summary>
     ''' Returns the text of the named attribute of node, or an empty string when the attribute is
-    ''' absent. After this call an absent attribute and an empty one look the same, and the writers
+    ''' absent. A present attribute is also added to StructureLevels with level and the node's
+    ''' name. After this call an absent attribute and an empty one look the same, and the writers
     ''' treat both as absent through ValueExists. node must be an element, because its Attributes
     ''' collection is used without a check.
     ''' </summary>
@@ -71,6 +72,7 @@ Public Class ISODefsXML
         Dim bs As String = String.Empty
         If Not currentNode.Attributes.GetNamedItem(name) Is Nothing Then
             bs = currentNode.Attributes.GetNamedItem(name).InnerText
+            StructureLevels.Add(New StructureLevel With {.structLevel = level, .structName = currentNode.Name, .attribName = name, .attribValue = bs})
         End If
 
         Return bs
