@@ -37,7 +37,7 @@ Public Class ISODefsXML
     Private rootNode As XmlNode
     ''' <summary>
     ''' Holds the main document between LoadXMLFile and ReadISO11783_TaskData. ReleaseXMLFile sets
-    ''' it to Nothing.
+    ''' it to Nothing, and the next LoadXMLFile loads into a new document.
     ''' </summary>
     Private xmlDoc As New XmlDocument
     ''' <summary>
@@ -98,10 +98,10 @@ Public Class ISODefsXML
         Me.filepath = filepath
         Me.filename = filename
         Try
+            xmlDoc = New XmlDocument
             xmlDoc.Load(filepath & filename)
         Catch
-            ' Any exception counts as failure here, including a missing file, malformed XML, or a
-            ' document released by ReleaseXMLFile.
+            ' Any exception counts as failure here, including a missing file or malformed XML.
             result = False
         End Try
         Return result
@@ -1525,8 +1525,7 @@ Public Class ISODefsXML
     End Function
     ''' <summary>
     ''' Drops the main document so it can be collected, while ISO11783_TaskData keeps its data.
-    ''' After this, LoadXMLFile on the same instance returns False, because the Load call on Nothing
-    ''' raises an exception that its handler turns into False.
+    ''' LoadXMLFile on the same instance afterwards loads into a new document.
     ''' </summary>
     Public Sub ReleaseXMLFile()
         xmlDoc = Nothing
