@@ -1763,7 +1763,7 @@ Public Class ISODefsXML
                             sw.Write(" E=" & qt & SECS.Escape(ISO11783_TaskData.Devices(i).DeviceProcessData(j).DeviceProcessDataDesignator) & qt)
                         End If
                         If ValueExists(ISO11783_TaskData.Devices(i).DeviceProcessData(j).DeviceValuePresentationObjectId) Then
-                            sw.Write(" F=" & qt & ISO11783_TaskData.Devices(i).DeviceProcessData(j).DeviceValuePresentationObjectId & qt)
+                            sw.Write(" F=" & qt & SECS.Escape(ISO11783_TaskData.Devices(i).DeviceProcessData(j).DeviceValuePresentationObjectId) & qt)
                         End If
                         sw.Write(" />" & e)
                     Next
