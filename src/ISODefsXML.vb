@@ -1839,19 +1839,19 @@ Public Class ISODefsXML
     Public Sub WriteISO11783_TaskData(ByVal sw As StreamWriter)
         ' VersionMajor, VersionMinor and the two ManagementSoftware attributes are always written,
         ' even when empty. The TaskController attributes are written only when set.
-        sw.Write("<ISO11783_TaskData VersionMajor=" & qt & ISO11783_TaskData.VersionMajor & qt _
-                 & " VersionMinor=" & qt & ISO11783_TaskData.VersionMinor & qt _
-                 & " ManagementSoftwareManufacturer=" & qt & ISO11783_TaskData.ManagementSoftwareManufacturer & qt _
-                 & " ManagementSoftwareVersion=" & qt & ISO11783_TaskData.ManagementSoftwareVersion & qt)
+        sw.Write("<ISO11783_TaskData VersionMajor=" & qt & SECS.Escape(ISO11783_TaskData.VersionMajor) & qt _
+                 & " VersionMinor=" & qt & SECS.Escape(ISO11783_TaskData.VersionMinor) & qt _
+                 & " ManagementSoftwareManufacturer=" & qt & SECS.Escape(ISO11783_TaskData.ManagementSoftwareManufacturer) & qt _
+                 & " ManagementSoftwareVersion=" & qt & SECS.Escape(ISO11783_TaskData.ManagementSoftwareVersion) & qt)
         If ValueExists(ISO11783_TaskData.TaskControllerManufacturer) Then
-            sw.Write(" TaskControllerManufacturer=" & qt & ISO11783_TaskData.TaskControllerManufacturer & qt)
+            sw.Write(" TaskControllerManufacturer=" & qt & SECS.Escape(ISO11783_TaskData.TaskControllerManufacturer) & qt)
         End If
         If ValueExists(ISO11783_TaskData.TaskControllerVersion) Then
-            sw.Write(" TaskControllerVersion=" & qt & ISO11783_TaskData.TaskControllerVersion & qt)
+            sw.Write(" TaskControllerVersion=" & qt & SECS.Escape(ISO11783_TaskData.TaskControllerVersion) & qt)
         End If
         ' DataTransferOrigin is always written, and it closes the root's opening tag. Every child
         ' record follows until the closing tag below.
-        sw.Write(" DataTransferOrigin=" & qt & ISO11783_TaskData.DataTransferOrigin & qt & ">" & e)
+        sw.Write(" DataTransferOrigin=" & qt & SECS.Escape(ISO11783_TaskData.DataTransferOrigin) & qt & ">" & e)
         ' Output groups records by type in this order, whatever their interleaving in the source
         ' file. The sequence must stay in step with the read order if files are to round-trip
         ' unchanged in order.

@@ -161,14 +161,16 @@ Public Class ISODefsXMLTests
     End Sub
 
     <Fact>
-    Public Sub WriteDefsToFile_EscapesPartfieldPoint()
+    Public Sub WriteDefsToFile_EscapesRootAndPartfieldPoint()
         Dim dir As String = Folder()
         Dim defs As New ISODefsXML
+        defs.ISO11783_TaskData.ManagementSoftwareManufacturer = "Smith & <Co> ""X"""
         Dim point As New Point With {.PointType = "2", .PointDesignator = "gate <1> & ""A""", .PositionNorth = "52<", .PositionEast = "7.3"}
         defs.ISO11783_TaskData.Partfields = {New Partfield With {.PartfieldId = "PFD1", .Points = {point}}}
         defs.WriteDefsToFile(dir & "OUT.XML")
-        Dim back As Point = Read(dir, "OUT.XML").ISO11783_TaskData.Partfields(0).Points.Single()
-        Assert.Equal({point.PointDesignator, point.PositionNorth}, {back.PointDesignator, back.PositionNorth})
+        Dim d As ISO11783_TaskData = Read(dir, "OUT.XML").ISO11783_TaskData
+        Dim back As Point = d.Partfields(0).Points.Single()
+        Assert.Equal({point.PointDesignator, point.PositionNorth, "Smith & <Co> ""X"""}, {back.PointDesignator, back.PositionNorth, d.ManagementSoftwareManufacturer})
     End Sub
 
     <Fact>
