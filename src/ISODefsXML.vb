@@ -67,15 +67,13 @@ Public Class ISODefsXML
     ''' collection is used without a check.
     ''' </summary>
     Public Function GetAttributeValue(ByVal level As Integer, ByVal node As XmlNode, ByVal name As String) As String
-        Dim currentNode As XmlNode = node
-
-        Dim bs As String = String.Empty
-        If Not currentNode.Attributes.GetNamedItem(name) Is Nothing Then
-            bs = currentNode.Attributes.GetNamedItem(name).InnerText
-            StructureLevels.Add(New StructureLevel With {.structLevel = level, .structName = currentNode.Name, .attribName = name, .attribValue = bs})
+        Dim value As String = String.Empty
+        If Not node.Attributes.GetNamedItem(name) Is Nothing Then
+            value = node.Attributes.GetNamedItem(name).InnerText
+            StructureLevels.Add(New StructureLevel With {.structLevel = level, .structName = node.Name, .attribName = name, .attribValue = value})
         End If
 
-        Return bs
+        Return value
     End Function
     ''' <summary>
     ''' Returns the list instance itself, not a copy, so changes the caller makes to it are visible
@@ -1475,7 +1473,6 @@ Public Class ISODefsXML
         Dim total As Integer
         Dim iNode As XmlNode
         Dim nodeList As XmlNodeList
-        result = Nothing
         nodeList = currentNode.SelectNodes("./WAN")
         total = nodeList.Count
         If total > 0 Then
