@@ -664,15 +664,15 @@ Public Class ISODefsXML
     ''' </summary>
     Public Sub ReadExternalFileReferences(ByVal currentNode As XmlNode)
         level = level + 1
-        Dim iNode0 As XmlNode
+        Dim xfrNode As XmlNode
         Dim nodeList As XmlNodeList
         nodeList = currentNode.SelectNodes("./XFR")
         For i = 0 To nodeList.Count - 1
-            iNode0 = nodeList(i)
+            xfrNode = nodeList(i)
             ' A local document is used so the field xmlDoc, and rootNode inside it, still belong
             ' to the main file while the loop goes on through the other references.
             Dim xmlDoc As New XmlDocument()
-            Dim externalFile As String = filepath & GetAttributeValue(level, iNode0, "A") & ".xml"
+            Dim externalFile As String = filepath & GetAttributeValue(level, xfrNode, "A") & ".xml"
             ' A reference whose resolved path leaves the base folder is skipped without any
             ' message. Nothing from that file is loaded, and the loop moves on to the next XFR.
             If Not IsInsideBaseFolder(externalFile) Then
@@ -684,13 +684,13 @@ Public Class ISODefsXML
             xmlDoc.Load(externalFile)
             ' The external file's root element must be XFC. Each reader below then selects its
             ' record elements as direct children of that root.
-            Dim iNode As XmlNode = xmlDoc.SelectSingleNode("./XFC")
+            Dim xfcNode As XmlNode = xmlDoc.SelectSingleNode("./XFC")
             ' The record type comes from the first three characters of the file name, upper-cased,
             ' not from the file's content. A file whose prefix matches none of the cases is loaded
             ' but adds nothing.
-            Select Case GetAttributeValue(level, iNode0, "A").Substring(0, 3).ToUpper
+            Select Case GetAttributeValue(level, xfrNode, "A").Substring(0, 3).ToUpper
                 Case "CCT"
-                    Dim cct() As CodedComment = ReadCodedComments(iNode)
+                    Dim cct() As CodedComment = ReadCodedComments(xfcNode)
                     Dim totalcct As Integer = 0
                     ' The array is Nothing when the main file had no inline records of this type,
                     ' so the existing count starts at 0 and the file's records begin at index 0.
@@ -705,7 +705,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.CodedComments(totalcct + j) = cct(j)
                     Next
                 Case "CCG"
-                    Dim ccg() As CodedCommentGroup = ReadCodedCommentGroups(iNode)
+                    Dim ccg() As CodedCommentGroup = ReadCodedCommentGroups(xfcNode)
                     Dim totalccg As Integer = 0
                     If ISO11783_TaskData.CodedCommentGroups IsNot Nothing Then
                         totalccg = ISO11783_TaskData.CodedCommentGroups.Length
@@ -715,7 +715,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.CodedCommentGroups(totalccg + j) = ccg(j)
                     Next
                 Case "CLD"
-                    Dim cld() As ColourLegend = ReadColourLegends(iNode)
+                    Dim cld() As ColourLegend = ReadColourLegends(xfcNode)
                     Dim totalcld As Integer = 0
                     If ISO11783_TaskData.ColourLegends IsNot Nothing Then
                         totalcld = ISO11783_TaskData.ColourLegends.Length
@@ -725,7 +725,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.ColourLegends(totalcld + j) = cld(j)
                     Next
                 Case "CPC"
-                    Dim cpc() As CulturePractice = ReadCulturePractices(iNode)
+                    Dim cpc() As CulturePractice = ReadCulturePractices(xfcNode)
                     Dim totalcpc As Integer = 0
                     If ISO11783_TaskData.CulturePractices IsNot Nothing Then
                         totalcpc = ISO11783_TaskData.CulturePractices.Length
@@ -735,7 +735,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.CulturePractices(totalcpc + j) = cpc(j)
                     Next
                 Case "CTP"
-                    Dim ctp() As CropType = ReadCropTypes(iNode)
+                    Dim ctp() As CropType = ReadCropTypes(xfcNode)
                     Dim totalctp As Integer = 0
                     If ISO11783_TaskData.CropTypes IsNot Nothing Then
                         totalctp = ISO11783_TaskData.CropTypes.Length
@@ -748,7 +748,7 @@ Public Class ISODefsXML
                     ' Records from referenced files land after the inline ones. They keep the
                     ' order of the XFR elements and then the order inside each file, and every
                     ' case below follows the same rule.
-                    Dim ct() As Customer = ReadCustomers(iNode)
+                    Dim ct() As Customer = ReadCustomers(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Customers IsNot Nothing Then
                         total = ISO11783_TaskData.Customers.Length
@@ -758,7 +758,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.Customers(total + j) = ct(j)
                     Next
                 Case "DVC"
-                    Dim dev() As Device = ReadDevices(iNode)
+                    Dim dev() As Device = ReadDevices(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Devices IsNot Nothing Then
                         total = ISO11783_TaskData.Devices.Length
@@ -768,7 +768,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.Devices(total + j) = dev(j)
                     Next
                 Case "FRM"
-                    Dim frm() As Farm = ReadFarms(iNode)
+                    Dim frm() As Farm = ReadFarms(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Farms IsNot Nothing Then
                         total = ISO11783_TaskData.Farms.Length
@@ -778,7 +778,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.Farms(total + j) = frm(j)
                     Next
                 Case "OTQ"
-                    Dim otq() As OperationTechnique = ReadOperationTechniques(iNode)
+                    Dim otq() As OperationTechnique = ReadOperationTechniques(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.OperationTechniques IsNot Nothing Then
                         total = ISO11783_TaskData.OperationTechniques.Length
@@ -788,7 +788,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.OperationTechniques(total + j) = otq(j)
                     Next
                 Case "PDT"
-                    Dim pdt() As Product = ReadProducts(iNode)
+                    Dim pdt() As Product = ReadProducts(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Products IsNot Nothing Then
                         total = ISO11783_TaskData.Products.Length
@@ -798,7 +798,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.Products(total + j) = pdt(j)
                     Next
                 Case "PFD"
-                    Dim pfd() As Partfield = ReadPartfields(iNode)
+                    Dim pfd() As Partfield = ReadPartfields(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Partfields IsNot Nothing Then
                         total = ISO11783_TaskData.Partfields.Length
@@ -808,7 +808,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.Partfields(total + j) = pfd(j)
                     Next
                 Case "PGP"
-                    Dim pgp() As ProductGroup = ReadProductGroups(iNode)
+                    Dim pgp() As ProductGroup = ReadProductGroups(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.ProductGroups IsNot Nothing Then
                         total = ISO11783_TaskData.ProductGroups.Length
@@ -818,7 +818,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.ProductGroups(total + j) = pgp(j)
                     Next
                 Case "TSK"
-                    Dim tsk() As Task = ReadTasks(iNode)
+                    Dim tsk() As Task = ReadTasks(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Tasks IsNot Nothing Then
                         total = ISO11783_TaskData.Tasks.Length
@@ -828,7 +828,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.Tasks(total + j) = tsk(j)
                     Next
                 Case "VPN"
-                    Dim vpn() As ValuePresentation = ReadValuePresentations(iNode)
+                    Dim vpn() As ValuePresentation = ReadValuePresentations(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.ValuePresentations IsNot Nothing Then
                         total = ISO11783_TaskData.ValuePresentations.Length
@@ -838,7 +838,7 @@ Public Class ISODefsXML
                         ISO11783_TaskData.ValuePresentations(total + j) = vpn(j)
                     Next
                 Case "WKR"
-                    Dim wkr() As Worker = ReadWorkers(iNode)
+                    Dim wkr() As Worker = ReadWorkers(xfcNode)
                     Dim total As Integer = 0
                     If ISO11783_TaskData.Workers IsNot Nothing Then
                         total = ISO11783_TaskData.Workers.Length
