@@ -50,7 +50,7 @@ Public Class ISODefsXML
     ''' quote inside a value into &amp;quot;, and &lt;, &gt;, ' and &amp; into their entities, so
     ''' escaped text cannot end a value early or open a new tag.
     ''' </summary>
-    Public qt As String = ChrW(&H22) 'schreibt einen "-Zeichen
+    Public qt As String = ControlChars.Quote 'schreibt einen "-Zeichen
 
     Structure StructureLevel
         Dim structLevel As Integer
